@@ -54,6 +54,10 @@ Friend Class UnitSystem
         eusMetricK = 6
         eusHyprotechSI = 7
         ''' <summary>
+        ''' The thermo engine's own SI set, the same set as eusHyprotechSI.
+        ''' </summary>
+        eusZenrevikSI = 7
+        ''' <summary>
         ''' This is not a real unit set. Every method replaces it with the current UnitSet before
         ''' use.
         ''' </summary>
