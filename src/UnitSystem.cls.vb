@@ -3,7 +3,7 @@
 ''' set. It also gives the unit label for each kind of quantity. Callers pass
 ''' eUnitSet.eusCurrentDisplayUnits to mean "whatever UnitSet currently is".
 ''' </summary>
-Friend Class UnitSystem
+Public Class UnitSystem
     Private bInitOK As Boolean
 
     ''' <summary>
@@ -73,7 +73,7 @@ Friend Class UnitSystem
 
 
     Public Function DisplayUnit(ByRef UnitMeasure As eUnitMeasure) As String
-        Return Nothing
+        Return getUnitString(eUnitSet.eusCurrentDisplayUnits, UnitMeasure)
     End Function
 
     Public Function DisplayText(ByRef InternalValue As Object, ByRef UnitMeasure As eUnitMeasure, ByRef sFormat As String) As String

@@ -120,7 +120,7 @@ Public Function LoadRegistryInfo(ByRef ModelPath As String, ByRef DatabasePath A
 
         Dim i As Short
         i = keyval.ToString.LastIndexOf("\")
-        sTemp = Left(keyval, i - 1)
+        sTemp = Left(keyval, i)
 
         Dim out As String
 
