@@ -640,7 +640,6 @@ DoEpilog:
                         eoProperty.EvaluatePhaseProperty(Hliqsphct, phases(nLiqEq))
                         eoProperty.EvaluatePhaseProperty(empEnthalpy, phases(nLiqEq))
                         'Properties must be converted from Zenrevik to internal units before assignment
-                        pProperty.SpecificEnthalpy = pProperty.SpecificEnthalpy + phases(nLiqEq).Enthalpy * phases(nLiqEq).PhaseFraction
                         ePhaseContainer = phases(nLiqEq)
                         zenrevikEnthalpy = ePhaseContainer.GetPropertyValue(lMoWei)
                         If ePhaseTypeS = ThContainersLib.tagPhaseTypeEnum.ePHTLiquid Then
