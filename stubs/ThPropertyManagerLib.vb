@@ -25,7 +25,7 @@ Namespace ThPropertyManagerLib
     Public Class COTHPropertyManager
         Implements IThermoProperty
 
-        Friend Const R As Double = 8.314
+        Private Const R As Double = 8.314
         Private Const TREF As Double = 298.15
         Private ReadOnly mCompounds As COTHCompoundCollection
 
