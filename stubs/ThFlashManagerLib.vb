@@ -7,6 +7,7 @@ Namespace ThFlashManagerLib
     Public Class COTHFlashManager
         Private ReadOnly mCompounds As COTHCompoundCollection
         Private ReadOnly mPM As ThPropertyManagerLib.COTHPropertyManager
+        Private ReadOnly mPER As New ThPropertyManagerLib.COTHPropertyEnumerationRegistry
 
         Friend Sub New(ByVal Compounds As COTHCompoundCollection, ByVal PM As ThPropertyManagerLib.COTHPropertyManager)
             mCompounds = Compounds
@@ -57,7 +58,7 @@ Namespace ThFlashManagerLib
             Next
             SetPhase(vapour, T, P, y, V, bVapourFractionGiven Or V > 0)
             SetPhase(liquid, T, P, x, 1 - V, bVapourFractionGiven Or V < 1)
-            mPM.EvaluatePhaseProperty(Array.IndexOf(ThPropertyManagerLib.COTHPropertyEnumerationRegistry.Names, "MolecularWeight"), overall)
+            mPM.EvaluatePhaseProperty(mPER.GetPropertyIDByName("MolecularWeight"), overall)
         End Sub
 
         Private Sub SetPhase(ByVal Phase As COTHPhase, ByVal T As Double, ByVal P As Double, ByVal Composition As ThUtilityLib.COTHRealArray, ByVal Fraction As Double, ByVal bActive As Boolean)
@@ -69,7 +70,7 @@ Namespace ThFlashManagerLib
             Phase.PhaseStatus = If(bActive, tagPhaseStatusEnum.ePHSActive, tagPhaseStatusEnum.ePHSInactive)
             If bActive Then
                 For Each name As String In {"MolecularWeight", "Enthalpy"}
-                    mPM.EvaluatePhaseProperty(Array.IndexOf(ThPropertyManagerLib.COTHPropertyEnumerationRegistry.Names, name), Phase)
+                    mPM.EvaluatePhaseProperty(mPER.GetPropertyIDByName(name), Phase)
                 Next
             End If
         End Sub
