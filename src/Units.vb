@@ -104,6 +104,12 @@ Module Units
         If iPositionInTable = 16 Then
           bUseAIMMF_K = True
         End If
+      ElseIf iUnitsIn = 5 Then
+        ' Unit 5 maps to column 3, as in fn_sGetUnitsText, and keeps temperature in kelvin.
+        iActualUnits = iUnitsIn - 2 'uses Gage units
+        If iPositionInTable = 16 Then
+          bUseAIMMF_K = True
+        End If
       ElseIf iUnitsIn = 7 Then
         ' Unit 7 maps to column 4. Temperature in this system also stays in kelvin.
         iActualUnits = iUnitsIn - 3 'uses Gage units
@@ -567,7 +573,7 @@ Module Units
   msUnitText(2, 35) = "in H20      "
   msUnitText(3, 35) = "mm H20      "
   mfUnitConversion(2, 35) = 249.089
-  mfUnitConversion(3, 35) = 133.322
+  mfUnitConversion(3, 35) = 9.80665
   mfUnitConversion(1, 35) = 1.0# ' for internal
 
   msUnitName(36) = "Fan speed      "
@@ -593,7 +599,7 @@ Module Units
   msUnitText(1, 38) = "m" & gsCubedSymbol & "          "
   msUnitText(2, 38) = "ft" & gsCubedSymbol & "         "
   msUnitText(3, 38) = "m" & gsCubedSymbol & "          "
-  mfUnitConversion(2, 38) = 1.0#
+  mfUnitConversion(2, 38) = 0.0283168
   mfUnitConversion(3, 38) = 1.0#
   mfUnitConversion(1, 38) = 1.0# ' for internal
 

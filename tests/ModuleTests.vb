@@ -41,6 +41,13 @@ Public Class ModuleTests
         Assert.Equal(300.0F, fOut)
         sb_ConvertUnits(0, 7, 9, 2.5, fOut, sText, sName)
         Assert.Equal(2500.0F, fOut)
+        sb_ConvertUnits(1, 5, 12, 98066.5, fOut, sText, sName)
+        Assert.Equal(1.0F, fOut)
+        ' 10 mm of water is 98.07 Pa and 100 ft3 is 2.83 m3.
+        sb_ConvertUnits(0, 3, 35, 10, fOut, sText, sName)
+        Assert.Equal(98.07, fOut, 2)
+        sb_ConvertUnits(0, 2, 38, 100, fOut, sText, sName)
+        Assert.Equal(2.83, fOut, 2)
         Assert.Equal("K", fn_sGetUnitsText(4, 16))
         Assert.Equal("bar(abs)", fn_sGetUnitsText(4, 12))
         Assert.Equal("kPa", fn_sGetUnitsText(7, 12))
