@@ -454,7 +454,7 @@ DoEpilog:
             dMolecularWeight = ePhaseContainer.GetPropertyValue(mPER.GetPropertyIDByName("MolecularWeight"))
 
             With pProperty
-                .Temperature = m_Units.ConvertToInternal(mPhase.Temperature, UnitSystem.eUnitMeasure.eumTemperature, UnitSystem.eUnitSet.eusZenrevikSI)
+                .Temperature = mPhase.Temperature
                 'Calculate quality
                 Dim dSpVol As Double
                 dSpVol = 0.0#
@@ -839,8 +839,8 @@ DoEpilog:
         ' temperature-specified flashes only.
         If iPhase = 1 Or (CalculationType = ATVCTMethods.eCalculationMethod.cmUser And bLowNotFound) Then
             'No X defined points so just use pressure and temperature
-            definedTemps.Remove(definedTemps.Count - 1)
-            definedTemps.Remove(0)
+            definedTemps.Remove(T2)
+            definedTemps.Remove(T1)
             FlashTmethod(ThermoObject, fMole, P, definedTemps, colProperties, Units, MolWt)
         Else
             ' --------------------------------------------------------------------------------
@@ -1215,8 +1215,8 @@ EndSel:
                 'Define case where two phases are present
 
                 If iPhase <> 1 Then
-                    definedTemps.Remove(definedTemps.Count)
-                    definedTemps.Remove(1)
+                    definedTemps.Remove(T2)
+                    definedTemps.Remove(T1)
                     FlashTmethod(ThermoObject, fMole, P, definedTemps, colProperties, Units, MolWt)
                     If Not bBubbleOrDewPointNotFound And Not bDewPointNotFound Then
                         ' In the user case an extra point is added near the bubble point only when
@@ -1365,6 +1365,7 @@ EndSel:
         objD.Liquid2SurfaceTension = objS.Liquid2SurfaceTension
         objD.LiquidPhase2Enthalpy = objS.LiquidPhase2Enthalpy
         objD.LiquidPhase2MolecularWeight = objS.LiquidPhase2MolecularWeight
+        objD.LiquidPhaseFraction = objS.LiquidPhaseFraction
         objD.Liquid2PhaseFraction = objS.Liquid2PhaseFraction
         objD.HasLiquid = objS.HasLiquid
         objD.HasVapour = objS.HasVapour
@@ -1676,9 +1677,9 @@ EndSel:
         Dim errMsg3 As String
         Try
             If myPoints.Count > 0 Then
-                hvtemp1 = myPoints(1).SpecificEnthalpy
-                t1 = myPoints(1).Temperature
-                qty1 = myPoints(1).Quality
+                hvtemp1 = myPoints(0).SpecificEnthalpy
+                t1 = myPoints(0).Temperature
+                qty1 = myPoints(0).Quality
                 I = 0
                 For Each collItem In myPoints
                     I = I + 1

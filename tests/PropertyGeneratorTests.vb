@@ -51,6 +51,8 @@ Public Class PropertyGeneratorTests
             Dim dew As PropertyPoint = Assert.Single(points, Function(p) p.IsDewPoint)
             Assert.InRange(CDbl(dew.Temperature) - CDbl(bubble.Temperature), 15.0, 30.0)
             For Each p As PropertyPoint In points
+                ' The sorted copies keep the liquid's mass fraction.
+                Assert.Equal(1.0, CDbl(p.Quality) + CDbl(p.LiquidPhaseFraction), 6)
                 If p.Temperature < bubble.Temperature Then
                     Assert.True(p.HasLiquid And Not p.HasVapour)
                     ' One phase: the stream's enthalpy is that phase's enthalpy.
@@ -84,6 +86,9 @@ Public Class PropertyGeneratorTests
         Assert.InRange(CDbl(points(2).Temperature), 310.0, 330.0)
         Assert.True(points(2).IsBubblePoint)
         Assert.True(points(4).IsDewPoint)
+        ' A range that starts at the bubble point gets no second point there.
+        Assert.True(generator.Calculate(2, {CDbl(points(2).Temperature), 330.0, 400.0}, 12, ATVCTMethods.eCalculationMethod.cmUser, True))
+        Assert.Equal(4, Table(generator, 0).Count)
     End Sub
 
     <Fact>
