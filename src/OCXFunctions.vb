@@ -454,7 +454,7 @@ DoEpilog:
             dMolecularWeight = ePhaseContainer.GetPropertyValue(mPER.GetPropertyIDByName("MolecularWeight"))
 
             With pProperty
-                .Temperature = mPhase.Temperature
+                .Temperature = m_Units.ConvertToInternal(mPhase.Temperature, UnitSystem.eUnitMeasure.eumTemperature, UnitSystem.eUnitSet.eusZenrevikSI)
                 'Calculate quality
                 Dim dSpVol As Double
                 dSpVol = 0.0#
@@ -675,7 +675,6 @@ DoEpilog:
         Dim pProperty As PropertyPoint
         pProperty = objPropPoint
         With pProperty
-            .Temperature = m_Units.ConvertToInternal(objPropPoint.Temperature, UnitSystem.eUnitMeasure.eumTemperature, UnitSystem.eUnitSet.eusZenrevikSI)
             .liquidDensity = m_Units.ConvertToInternal(objPropPoint.liquidDensity, UnitSystem.eUnitMeasure.eumDensity, UnitSystem.eUnitSet.eusZenrevikSI)
             .Liquid2Density = m_Units.ConvertToInternal(objPropPoint.Liquid2Density, UnitSystem.eUnitMeasure.eumDensity, UnitSystem.eUnitSet.eusZenrevikSI)
 
