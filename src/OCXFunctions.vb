@@ -168,7 +168,6 @@ Module OCXFunctions
         Dim gasPhase As ThContainersLib.COTHPhase = New ThContainersLib.COTHPhaseClass
         Dim RealArray As ThUtilityLib.COTHRealArray = New ThUtilityLib.COTHRealArrayClass
         Dim RetVal As Short
-        Dim bSinglePhase As Boolean
         Dim sFlashSinglePhase As String
         RetVal = 0
         sFlashSinglePhase = ""
@@ -412,32 +411,21 @@ DoEpilog:
                                  ByRef m_Units As BrisaFen.UnitSystem, _
                                  ByRef mMolWeight As Object) As PropertyPoint
 
-        Dim sPhaseTypeS As String   'String Value of phase type
-        Dim sPropertyName As String
         Dim dMolecularWeight As Double
-        Dim nProps As Short
         Dim empEnthalpy As Integer
         Dim lEnthId As Integer
         Dim eoProperty As ThPropertyManagerLib.IThermoProperty
         Dim ePhaseContainer As ThContainersLib.IEnumeratedPropertyContainer
-        Dim phaseID As Integer
-        Dim liqDensity As Double, liqSpecHeat As Double, vapDensity As Double, vapSpecHeat As Double
-        Dim vapViscosity As Double, vapThermCond As Double
-
-        Dim liqViscosity As Double, liqThermCond As Double
-        Dim vapMolWt As Double, liqMolWt As Double
-        Dim nVapPh As Integer, nLiqPh As Integer
+        Dim nLiqPh As Integer
         Dim lMoWei As Integer
-        Dim totalMassFraction As Double
         Dim phases(-1) As ThContainersLib.COTHPhase
         Dim surfTension As Integer
         Dim zenrevikEnthalpy As Double
-        Dim Hlcond As Integer, Hvcond As Integer, Hliqsphct As Integer, Hvapsphct As Integer
-        Dim HvisL As Integer, HvisV As Integer
+        Dim Hlcond As Integer, Hliqsphct As Integer
+        Dim HvisL As Integer
         Dim pProperty As PropertyPoint
         Dim nVapEq As Short
         Dim nLiqEq As Short
-        Dim nOthEq As Short
         Dim dFrac As Double
         Try
             pProperty = objProperty
@@ -466,14 +454,12 @@ DoEpilog:
                 dLiquidFlow = 0
                 dLiquid2Flow = 0
 
-                Dim comp As Object
                 Dim comp1 As Object
                 Dim comp2 As Object
                 Dim liq1phases As Short
                 Dim liq2phases As Short
                 Dim vapphases As Short
 
-                comp = .CompLiquidMassFraction
                 comp1 = .CompLiquidMassFraction
                 comp2 = .CompLiquid2MassFraction
                 liq1phases = 0
@@ -771,11 +757,8 @@ DoEpilog:
         Dim Q As Double
         'Maximum number of points must be 24
         Dim nMaxPoints As Short
-        Dim nMinPoints As Short
-        Dim nLowPoints As Short
 
         Dim RetVal As Short
-        Dim iPressureLevel As Short
         Dim QStart As Double
         Dim QEnd As Double
         Dim H As Double

@@ -80,11 +80,9 @@ Public Class UnitSystem
 
         Dim sSI_Unit As String
         Dim sDisp_Unit As String
-        Dim sDisplayText As Object
 
         Dim dblValue As Double
         Dim dblInternalValue As Double
-        Dim sngInternalValue As Single
         Dim sngValue As Single
         Dim sSI_U As String
         Dim sDisp_U As String
@@ -146,8 +144,6 @@ Error_Found:
 
     Public Function ConvertFromInternal(ByRef InternalValue As Object, ByRef UnitMeasure As eUnitMeasure, Optional ByRef UnitSystem As eUnitSet = eUnitSet.eusCurrentDisplayUnits) As Object
 
-        Dim dblValue As Double
-        Dim sngInternalValue As Single
         Dim sngValue As Single
         Dim sSI_U As String
         Dim sDisp_U As String
@@ -203,8 +199,6 @@ Error_Found:
 
     Public Function ConvertToInternal(ByRef InternalValue As Object, ByRef UnitMeasure As eUnitMeasure, Optional ByRef UnitSystem As eUnitSet = eUnitSet.eusCurrentDisplayUnits) As Object
 
-        Dim dblValue As Double
-        Dim sngInternalValue As Single
         Dim sngValue As Single
         Dim sSI_U As String
         Dim sDisp_U As String

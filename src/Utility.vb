@@ -22,8 +22,6 @@ Public Function CIntlSafeDbl(ByVal Expression As String) As Double
     '             Same syntax as Val but handles numbers with comma
     '             as decimal separator or comma as thousand separator
 
-    Dim sngThousandPos As Short
-    sngThousandPos = InStr(1, Expression, gsThousandSep)
     Expression = Replace(Expression, gsThousandSep, "")
     Expression = Replace(Expression, gsDecimalPoint, ".")
     ' Val accepts only "." as a decimal point in every culture. It stops at the first character it
@@ -87,15 +85,10 @@ End Function
 Public Function LoadRegistryInfo(ByRef ModelPath As String, ByRef DatabasePath As String) As Boolean
     'Returns true if OK
 
-    Dim valbuf, keyval As Object
+    Dim keyval As Object
 
     Dim sTemp As String
-    Dim sRegistry, sPath, lob, lpsz As String
-    Dim base As String
-    Dim reg As Integer
-    Dim hKey As Integer
-
-    Dim InstallFolder As String
+    Dim lpsz As String
 
     Dim regKey As String
     Dim registryKey As Microsoft.Win32.RegistryKey
