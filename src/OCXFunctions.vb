@@ -413,14 +413,14 @@ DoEpilog:
 
         Dim dMolecularWeight As Double
         Dim empEnthalpy As Integer
-        Dim lEnthId As Integer
+        Dim lMolVolId As Integer
         Dim eoProperty As ThPropertyManagerLib.IThermoProperty
         Dim ePhaseContainer As ThContainersLib.IEnumeratedPropertyContainer
         Dim nLiqPh As Integer
         Dim lMoWei As Integer
         Dim phases(-1) As ThContainersLib.COTHPhase
         Dim surfTension As Integer
-        Dim zenrevikEnthalpy As Double
+        Dim phaseMolWt As Double
         Dim Hlcond As Integer, Hliqsphct As Integer
         Dim HvisL As Integer
         Dim pProperty As PropertyPoint
@@ -431,7 +431,7 @@ DoEpilog:
             pProperty = objProperty
             pProperty.IsPropertiesComplete = True
             lMoWei = mPER.GetPropertyIDByName("MolecularWeight")
-            lEnthId = mPER.GetPropertyIDByName("MolarVolume")
+            lMolVolId = mPER.GetPropertyIDByName("MolarVolume")
             Hliqsphct = mPER.GetPropertyIDByName("Cp")
             HvisL = mPER.GetPropertyIDByName("Viscosity")
             Hlcond = mPER.GetPropertyIDByName("ThermalConductivity")
@@ -466,7 +466,7 @@ DoEpilog:
                 liq2phases = 0
                 vapphases = 0
                 Dim iIndex As Short
-                Dim iPhaseType As Object
+                Dim compVap As Object
                 For nVapEq = 0 To numPhases - 1
                     Dim ePhaseTypeS As Object
                     ReDim Preserve phases(nVapEq)
@@ -475,7 +475,7 @@ DoEpilog:
                     ePhaseTypeS = phases(nVapEq).phaseType
                     If phases(nVapEq).PhaseStatus = ThContainersLib.tagPhaseStatusEnum.ePHSActive Then
                         ePhaseContainer = phases(nVapEq)
-                        eoProperty.EvaluatePhaseProperty(lEnthId, phases(nVapEq))
+                        eoProperty.EvaluatePhaseProperty(lMolVolId, phases(nVapEq))
                         eoProperty.EvaluatePhaseProperty(HvisL, phases(nVapEq))
                         eoProperty.EvaluatePhaseProperty(Hlcond, phases(nVapEq))
                         If ePhaseTypeS = ThContainersLib.tagPhaseTypeEnum.ePHTLiquid Then
@@ -486,9 +486,9 @@ DoEpilog:
                         pProperty.SpecificEnthalpy = pProperty.SpecificEnthalpy + phases(nVapEq).Enthalpy * phases(nVapEq).PhaseFraction
                         'Properties must be converted from Zenrevik to internal units before assignment
                         ePhaseContainer = phases(nVapEq)
-                        ' zenrevikEnthalpy holds the phase molecular weight read with lMoWei. It is
-                        ' the divisor that turns the molar values below into per-mass values.
-                        zenrevikEnthalpy = ePhaseContainer.GetPropertyValue(lMoWei)
+                        ' The phase molecular weight is the divisor that turns the molar values
+                        ' below into per-mass values.
+                        phaseMolWt = ePhaseContainer.GetPropertyValue(lMoWei)
                         If ePhaseTypeS = ThContainersLib.tagPhaseTypeEnum.ePHTLiquid Then
                             liq1phases = liq1phases + 1
                             If liq1phases = 2 Then
@@ -496,7 +496,7 @@ DoEpilog:
                                 ' appears in one flash and no reference exists yet. Until then
                                 ' every liquid is stored as the first liquid.
                                 If mMolWeight = 0 Then
-                                    mMolWeight = zenrevikEnthalpy
+                                    mMolWeight = phaseMolWt
                                 End If
                             End If
                             ' The second liquid is picked out by molecular weight. A liquid within
@@ -506,16 +506,15 @@ DoEpilog:
                             ' liquid keeps its slot from one temperature point to the next. With
                             ' mMolWeight 18, a liquid of weight 18.5 falls inside 17.1 to 18.9 and
                             ' goes to liquid 2, while one of weight 90 goes to the first liquid.
-                            If mMolWeight = 0 Or mMolWeight < 0.95 * zenrevikEnthalpy Or mMolWeight > 1.05 * zenrevikEnthalpy Then
-                                .LiquidPhaseEnthalpy = phases(nVapEq).Enthalpy / zenrevikEnthalpy
-                                .LiquidPhaseMolecularWeight = zenrevikEnthalpy
-                                ' lEnthId is the MolarVolume property, so density is molecular
-                                ' weight over molar volume: 18 over 0.018 gives 1000. Cp is
-                                ' divided by molecular weight in the same way. Viscosity,
-                                ' conductivity and surface tension pass through unscaled, and a
-                                ' missing value comes back as Nothing.
-                                .liquidDensity = GetProperty(lEnthId, ePhaseContainer, 1, zenrevikEnthalpy)
-                                .liquidSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, 0, zenrevikEnthalpy)
+                            If mMolWeight = 0 Or mMolWeight < 0.95 * phaseMolWt Or mMolWeight > 1.05 * phaseMolWt Then
+                                .LiquidPhaseEnthalpy = phases(nVapEq).Enthalpy / phaseMolWt
+                                .LiquidPhaseMolecularWeight = phaseMolWt
+                                ' Density is molecular weight over molar volume: 18 over 0.018
+                                ' gives 1000. Cp is divided by molecular weight in the same way.
+                                ' Viscosity, conductivity and surface tension pass through
+                                ' unscaled, and a missing value comes back as Nothing.
+                                .liquidDensity = GetProperty(lMolVolId, ePhaseContainer, 1, phaseMolWt)
+                                .liquidSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, 0, phaseMolWt)
                                 .LiquidViscosity = GetProperty(HvisL, ePhaseContainer, , 0)
                                 .LiquidThermalConductivity = GetProperty(Hlcond, ePhaseContainer, 2, 0.0#)
                                 .SurfaceTension = GetProperty(surfTension, ePhaseContainer)
@@ -524,7 +523,7 @@ DoEpilog:
                                 ' Phase fraction times molecular weight is the mass of this phase
                                 ' per mole of feed, so the fractions worked out after the loop are
                                 ' mass fractions.
-                                liquid = dFrac * zenrevikEnthalpy
+                                liquid = dFrac * phaseMolWt
                                 'Initialise composition array the first time with the number of compounds
                                 'read back from the hysys composition array then refill it each time
                                 If liq1phases = 1 Then
@@ -544,17 +543,17 @@ DoEpilog:
                                 Next iIndex
                                 .CompLiquidMassFraction = comp1
                             Else
-                                mMolWeight = zenrevikEnthalpy
-                                .LiquidPhase2Enthalpy = phases(nVapEq).Enthalpy / zenrevikEnthalpy
-                                .LiquidPhase2MolecularWeight = zenrevikEnthalpy
-                                .Liquid2Density = GetProperty(lEnthId, ePhaseContainer, 1, zenrevikEnthalpy)
-                                .Liquid2SpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, 0, zenrevikEnthalpy)
+                                mMolWeight = phaseMolWt
+                                .LiquidPhase2Enthalpy = phases(nVapEq).Enthalpy / phaseMolWt
+                                .LiquidPhase2MolecularWeight = phaseMolWt
+                                .Liquid2Density = GetProperty(lMolVolId, ePhaseContainer, 1, phaseMolWt)
+                                .Liquid2SpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, 0, phaseMolWt)
                                 .Liquid2Viscosity = GetProperty(HvisL, ePhaseContainer, , 0)
                                 .Liquid2ThermalConductivity = GetProperty(Hlcond, ePhaseContainer, 2, 0.0#)
                                 .Liquid2SurfaceTension = GetProperty(surfTension, ePhaseContainer)
                                 dFrac = phases(nVapEq).PhaseFraction
                                 Dim liquid2 As Double
-                                liquid2 = dFrac * zenrevikEnthalpy
+                                liquid2 = dFrac * phaseMolWt
                                 'Initialise composition array the first time with the number of compounds
                                 'read back from the hysys composition array then refill it each time
                                 If liq2phases = 1 Then
@@ -572,21 +571,21 @@ DoEpilog:
                                 .CompLiquid2MassFraction = comp2
                             End If
                         Else
-                            .VapourPhaseEnthalpy = phases(nVapEq).Enthalpy / zenrevikEnthalpy
-                            .VapourPhaseMolecularWeight = zenrevikEnthalpy
-                            .VapourDensity = GetProperty(lEnthId, ePhaseContainer, 1, zenrevikEnthalpy)
-                            .VapourSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, 0, zenrevikEnthalpy)
+                            .VapourPhaseEnthalpy = phases(nVapEq).Enthalpy / phaseMolWt
+                            .VapourPhaseMolecularWeight = phaseMolWt
+                            .VapourDensity = GetProperty(lMolVolId, ePhaseContainer, 1, phaseMolWt)
+                            .VapourSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, 0, phaseMolWt)
                             .VapourViscosity = GetProperty(HvisL, ePhaseContainer, , 0)
                             .VapourThermalConductivity = GetProperty(Hlcond, ePhaseContainer, 2, 0.0#)
                             ' The vapour amount is assigned, not summed, so only the last active
                             ' vapour phase counts toward quality.
-                            dVapourFlow = phases(nVapEq).PhaseFraction * zenrevikEnthalpy
+                            dVapourFlow = phases(nVapEq).PhaseFraction * phaseMolWt
 
-                            iPhaseType = .CompVaporMassFraction
+                            compVap = .CompVaporMassFraction
                             For iIndex = 0 To phases(nVapEq).NumberOfCompounds - 1
-                                iPhaseType(iIndex) = phases(nVapEq).MolarComposition.IthValue(iIndex)
+                                compVap(iIndex) = phases(nVapEq).MolarComposition.IthValue(iIndex)
                             Next
-                            .CompVaporMassFraction = iPhaseType
+                            .CompVaporMassFraction = compVap
                         End If
                     Else
                         'Phase exists physically but is not active. Therefore liquid flow not relevant here
@@ -617,7 +616,7 @@ DoEpilog:
                     ePhaseTypeS = phases(nLiqEq).phaseType
                     If phases(nLiqEq).PhaseStatus = ThContainersLib.tagPhaseStatusEnum.ePHSActive Then
                         ePhaseContainer = phases(nLiqEq)
-                        eoProperty.EvaluatePhaseProperty(lEnthId, phases(nLiqEq))
+                        eoProperty.EvaluatePhaseProperty(lMolVolId, phases(nLiqEq))
                         eoProperty.EvaluatePhaseProperty(HvisL, phases(nLiqEq))
                         eoProperty.EvaluatePhaseProperty(Hlcond, phases(nLiqEq))
                         If ePhaseTypeS = ThContainersLib.tagPhaseTypeEnum.ePHTLiquid Then
@@ -627,7 +626,7 @@ DoEpilog:
                         eoProperty.EvaluatePhaseProperty(empEnthalpy, phases(nLiqEq))
                         'Properties must be converted from Zenrevik to internal units before assignment
                         ePhaseContainer = phases(nLiqEq)
-                        zenrevikEnthalpy = ePhaseContainer.GetPropertyValue(lMoWei)
+                        phaseMolWt = ePhaseContainer.GetPropertyValue(lMoWei)
                         If ePhaseTypeS = ThContainersLib.tagPhaseTypeEnum.ePHTLiquid Then
                             liquid1pointphases = liquid1pointphases + 1
                             If liquid1pointphases = 1 Then
