@@ -39,11 +39,8 @@ Public Class PropertyPoints
             Try
                 If vntIndexKey.GetType Is GetType(String) Then
                     'construct a keyvalue pair for me
-                    Dim realy As String
-                    realy = CStr(vntIndexKey)
                     Dim p As System.Collections.Generic.KeyValuePair(Of String, BrisaFen.PropertyPoint)
-                    p = GetKeyValuePair(realy)
-                    vntIndexKey = realy
+                    p = GetKeyValuePair(CStr(vntIndexKey))
                     Return p.Value
                 ElseIf Integer.TryParse(CStr(vntIndexKey), i) Then
                     Dim p As System.Collections.Generic.KeyValuePair(Of String, BrisaFen.PropertyPoint)
@@ -81,11 +78,8 @@ Public Class PropertyPoints
         Dim i As Integer
         If vntIndexKey.GetType Is GetType(String) Then
             'construct a keyvalue pair for me
-            Dim realy As String
-            realy = CStr(vntIndexKey)
             Dim p As System.Collections.Generic.KeyValuePair(Of String, BrisaFen.PropertyPoint)
-            p = GetKeyValuePair(realy)
-            vntIndexKey = realy
+            p = GetKeyValuePair(CStr(vntIndexKey))
             mCol.Remove(p)
         ElseIf Integer.TryParse(CStr(vntIndexKey), i) Then
             mCol.RemoveAt(i)
