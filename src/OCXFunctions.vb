@@ -513,10 +513,10 @@ DoEpilog:
                                 ' gives 1000. Cp is divided by molecular weight in the same way.
                                 ' Viscosity, conductivity and surface tension pass through
                                 ' unscaled, and a missing value comes back as Nothing.
-                                .liquidDensity = GetProperty(lMolVolId, ePhaseContainer, 1, phaseMolWt)
-                                .liquidSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, 0, phaseMolWt)
+                                .liquidDensity = GetProperty(lMolVolId, ePhaseContainer, PropertyType.Density, phaseMolWt)
+                                .liquidSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, PropertyType.SpecificHeat, phaseMolWt)
                                 .LiquidViscosity = GetProperty(HvisL, ePhaseContainer, , 0)
-                                .LiquidThermalConductivity = GetProperty(Hlcond, ePhaseContainer, 2, 0.0#)
+                                .LiquidThermalConductivity = GetProperty(Hlcond, ePhaseContainer, PropertyType.Other, 0.0#)
                                 .SurfaceTension = GetProperty(surfTension, ePhaseContainer)
                                 dFrac = phases(nVapEq).PhaseFraction
                                 Dim liquid As Double
@@ -546,10 +546,10 @@ DoEpilog:
                                 mMolWeight = phaseMolWt
                                 .LiquidPhase2Enthalpy = phases(nVapEq).Enthalpy / phaseMolWt
                                 .LiquidPhase2MolecularWeight = phaseMolWt
-                                .Liquid2Density = GetProperty(lMolVolId, ePhaseContainer, 1, phaseMolWt)
-                                .Liquid2SpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, 0, phaseMolWt)
+                                .Liquid2Density = GetProperty(lMolVolId, ePhaseContainer, PropertyType.Density, phaseMolWt)
+                                .Liquid2SpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, PropertyType.SpecificHeat, phaseMolWt)
                                 .Liquid2Viscosity = GetProperty(HvisL, ePhaseContainer, , 0)
-                                .Liquid2ThermalConductivity = GetProperty(Hlcond, ePhaseContainer, 2, 0.0#)
+                                .Liquid2ThermalConductivity = GetProperty(Hlcond, ePhaseContainer, PropertyType.Other, 0.0#)
                                 .Liquid2SurfaceTension = GetProperty(surfTension, ePhaseContainer)
                                 dFrac = phases(nVapEq).PhaseFraction
                                 Dim liquid2 As Double
@@ -573,10 +573,10 @@ DoEpilog:
                         Else
                             .VapourPhaseEnthalpy = phases(nVapEq).Enthalpy / phaseMolWt
                             .VapourPhaseMolecularWeight = phaseMolWt
-                            .VapourDensity = GetProperty(lMolVolId, ePhaseContainer, 1, phaseMolWt)
-                            .VapourSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, 0, phaseMolWt)
+                            .VapourDensity = GetProperty(lMolVolId, ePhaseContainer, PropertyType.Density, phaseMolWt)
+                            .VapourSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, PropertyType.SpecificHeat, phaseMolWt)
                             .VapourViscosity = GetProperty(HvisL, ePhaseContainer, , 0)
-                            .VapourThermalConductivity = GetProperty(Hlcond, ePhaseContainer, 2, 0.0#)
+                            .VapourThermalConductivity = GetProperty(Hlcond, ePhaseContainer, PropertyType.Other, 0.0#)
                             ' The vapour amount is assigned, not summed, so only the last active
                             ' vapour phase counts toward quality.
                             dVapourFlow = phases(nVapEq).PhaseFraction * phaseMolWt

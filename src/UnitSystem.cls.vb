@@ -351,10 +351,6 @@ Error_Found:
         Dim sUnitMeasureTypes(0 To 50) As String
         Dim sUnits(0 To 5, 0 To 50) As String
 
-        ' This is a local constant with the same value as the enum member. It is used only to
-        ' redirect HyprotechSI to row 4.
-        Const eusHtfsSIK As Short = 4
-
         Dim eCurUnitSet As eUnitSet
         Dim uiUnit As Short
         Dim uiUnitOfUnits As Short
@@ -373,7 +369,7 @@ Error_Found:
         uiUnitOfUnits = uiUnit
 
         ' Hyprotech SI uses the unit strings stored in row 4
-        If uiUnitOfUnits = eUnitSet.eusHyprotechSI Then uiUnitOfUnits = eusHtfsSIK
+        If uiUnitOfUnits = eUnitSet.eusHyprotechSI Then uiUnitOfUnits = eUnitSet.eusHtfsSIK
 
         ' In the K sets, temperature is always "K". Any other quantity uses the row 3 lower. For
         ' example, (eusMetricK, eumGaugePressure) reads row 3 and gives "kgf/cm2", and

@@ -52,22 +52,22 @@ Module Units
     '  in abs, so substitute either accordingly
     Select Case iActualUnits
       Case Is = 4, 6
-        If iPositionInTable = 16 Then
+        If iPositionInTable = UnitSystem.eUnitMeasure.eumTemperature Then
           sRetVal = "K" 'absolute always has temp in K
         Else
           ' Unit 4 reads column 1 and unit 6 reads column 3.
           iActualUnits = iActualUnits - 3 'uses Gage units
         End If
       Case Is = 5
-        If iPositionInTable = 16 Then
+        If iPositionInTable = UnitSystem.eUnitMeasure.eumTemperature Then
           sRetVal = "K" 'absolute always has temp in K
         Else
           ' Unit 5 reads column 3, the same as unit 6.
           iActualUnits = iActualUnits - 2 'uses Gage units
         End If
       Case Is = 7
-        If iPositionInTable = 12 Then sRetVal = "kPa"
-        If iPositionInTable = 16 Then sRetVal = "C"
+        If iPositionInTable = UnitSystem.eUnitMeasure.eumAbsolutePressure Then sRetVal = "kPa"
+        If iPositionInTable = UnitSystem.eUnitMeasure.eumTemperature Then sRetVal = "C"
         ' For unit 7, positions other than 12 and 16 show the column 0 label.
         iActualUnits = 0 'only used SI text and alias values
     End Select
@@ -101,19 +101,19 @@ Module Units
         ' Unit 4 maps to column 1 and unit 6 to column 3. Temperature in these systems stays in
         ' kelvin.
         iActualUnits = iUnitsIn - 3 'uses Gage units
-        If iPositionInTable = 16 Then
+        If iPositionInTable = UnitSystem.eUnitMeasure.eumTemperature Then
           bUseAIMMF_K = True
         End If
       ElseIf iUnitsIn = 5 Then
         ' Unit 5 maps to column 3, as in fn_sGetUnitsText, and keeps temperature in kelvin.
         iActualUnits = iUnitsIn - 2 'uses Gage units
-        If iPositionInTable = 16 Then
+        If iPositionInTable = UnitSystem.eUnitMeasure.eumTemperature Then
           bUseAIMMF_K = True
         End If
       ElseIf iUnitsIn = 7 Then
         ' Unit 7 maps to column 4. Temperature in this system also stays in kelvin.
         iActualUnits = iUnitsIn - 3 'uses Gage units
-        If iPositionInTable = 16 Then
+        If iPositionInTable = UnitSystem.eUnitMeasure.eumTemperature Then
           bUseAIMMF_K = True
         End If
       Else
@@ -123,7 +123,7 @@ Module Units
 
       If iConvertMode = 0 Then
         'Going to internal units
-        If iPositionInTable <> 16 Then
+        If iPositionInTable <> UnitSystem.eUnitMeasure.eumTemperature Then
           fValueOut = mfUnitConversion(iActualUnits, iPositionInTable) * fValueIn
           ' The limit is tested on the signed value, so no result of 1,000,000 or more is snapped.
           ' For example, 200 M N/m2 gives 2E+08 N/m2 and stays as computed.
@@ -168,7 +168,7 @@ Module Units
 
       Else
         'Going from internal units to external units
-        If iPositionInTable <> 16 Then
+        If iPositionInTable <> UnitSystem.eUnitMeasure.eumTemperature Then
           ' Divides by the same factor used on the way in. For example, 100000 Pa at position 12
           ' in column 2 gives 14.5038 psia.
           fValueOut = fValueIn / mfUnitConversion(iActualUnits, iPositionInTable)
