@@ -214,9 +214,9 @@ Module OCXFunctions
                     ' below 0.1 or above 0.9 select the near checks, so 0.001 is treated as
                     ' NearBubblePoint. Qualities from 0.1 to 0.9 get no check and are stored as
                     ' unnamed points.
-                    If Quality = CShort(0) Then
+                    If Quality = 0 Then
                         sFlashSinglePhase = "BubblePoint"
-                    ElseIf Quality = CShort(1) Then
+                    ElseIf Quality = 1 Then
                         sFlashSinglePhase = "DewPoint"
                     ElseIf Quality < 0.1 Then
                         sFlashSinglePhase = "NearBubblePoint"
@@ -527,8 +527,8 @@ DoEpilog:
                                 'Initialise composition array the first time with the number of compounds
                                 'read back from the hysys composition array then refill it each time
                                 If liq1phases = 1 Then
-                                    If CShort(phases(nVapEq).NumberOfCompounds Or 0) > nLiqPh Then
-                                        nLiqPh = CShort(phases(nVapEq).NumberOfCompounds Or 0)
+                                    If phases(nVapEq).NumberOfCompounds > nLiqPh Then
+                                        nLiqPh = phases(nVapEq).NumberOfCompounds
                                     End If
 
                                 End If

@@ -26,7 +26,7 @@ Public Class PressureLevel
             Value = CType(mvarValue, Double)
         End Get
         Set(ByVal Value As Double)
-            mvarValue = CType(Value, Double)
+            mvarValue = Value
         End Set
     End Property
 

@@ -44,7 +44,7 @@ Public Class PressureLevels
     ''' Enumerates the live list, so adding or removing during a For Each throws.
     ''' </summary>
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-        Return CType(mCol.GetEnumerator, System.Collections.IEnumerator)
+        Return mCol.GetEnumerator
     End Function
 
     Public Sub Remove(ByRef presLvl As BrisaFen.PressureLevel)

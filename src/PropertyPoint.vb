@@ -447,7 +447,7 @@ Public Class PropertyPoint
 
         Get
             ' Setup target array
-            Dim targetArray((mvarCompVapMassFraction.Length + 1) - 1) As Object
+            Dim targetArray(mvarCompVapMassFraction.Length) As Object
             ' Copy
             Array.Copy(mvarCompVapMassFraction, targetArray, mvarCompVapMassFraction.Length)
             ' Set Return Value
@@ -476,7 +476,7 @@ Public Class PropertyPoint
 
         Get
             ' Setup target array
-            Dim targetArray((mvarCompLiqMassFraction.Length + 1) - 1) As Object
+            Dim targetArray(mvarCompLiqMassFraction.Length) As Object
             ' Copy
             Array.Copy(mvarCompLiqMassFraction, targetArray, mvarCompLiqMassFraction.Length)
             ' Set Return Value
@@ -542,7 +542,7 @@ Public Class PropertyPoint
 
         Get
             ' Setup target array
-            Dim targetArray((mvarCompLiq2MassFraction.Length + 1) - 1) As Object
+            Dim targetArray(mvarCompLiq2MassFraction.Length) As Object
             ' Copy
             Array.Copy(mvarCompLiq2MassFraction, targetArray, mvarCompLiq2MassFraction.Length)
             ' Set Return Value

@@ -67,7 +67,7 @@ Public Class PropertyPoints
     ''' .Value.
     ''' </summary>
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-        Return CType(mCol.GetEnumerator, System.Collections.IEnumerator)
+        Return mCol.GetEnumerator
     End Function
 
     ''' <summary>

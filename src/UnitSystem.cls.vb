@@ -188,7 +188,7 @@ Error_Found:
             If Not IsNumeric(InternalValue) Then GoTo Error_Found
             eSI = CShort(UnitMeasure)
             sngValue = CSng(InternalValue)
-            eDisp = CShort(uiSet)
+            eDisp = uiSet
             ' Direction 1 converts from internal to display units, using uiSet as the target set.
             sb_ConvertUnits(1, eDisp, eSI, sngValue, sgnDisplayText, sDisp_U, sSI_U)
             result = sgnDisplayText
@@ -246,7 +246,7 @@ Error_Found:
                 ' An exception from the narrowing or from the conversion routine goes to
                 ' Error_Found.
                 sngValue = CSng(InternalValue)
-                eDisp = CShort(uiSet)
+                eDisp = uiSet
                 ' Direction 0 converts from the display set uiSet back to internal units.
                 sb_ConvertUnits(0, eDisp, eSI, sngValue, sgnDisplayText, sDisp_U, sSI_U)
                 ConvertToInternal = sgnDisplayText
