@@ -472,7 +472,7 @@ DoEpilog:
                     ReDim Preserve phases(nVapEq)
                     eoProperty = PM
                     phases(nVapEq) = mPhaseC.GetEquilibriumPhase(nVapEq)
-                    ePhaseTypeS = phases(nVapEq).phaseType
+                    ePhaseTypeS = phases(nVapEq).PhaseType
                     If phases(nVapEq).PhaseStatus = ThContainersLib.tagPhaseStatusEnum.ePHSActive Then
                         ePhaseContainer = phases(nVapEq)
                         eoProperty.EvaluatePhaseProperty(lMolVolId, phases(nVapEq))
@@ -513,8 +513,8 @@ DoEpilog:
                                 ' gives 1000. Cp is divided by molecular weight in the same way.
                                 ' Viscosity, conductivity and surface tension pass through
                                 ' unscaled, and a missing value comes back as Nothing.
-                                .liquidDensity = GetProperty(lMolVolId, ePhaseContainer, PropertyType.Density, phaseMolWt)
-                                .liquidSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, PropertyType.SpecificHeat, phaseMolWt)
+                                .LiquidDensity = GetProperty(lMolVolId, ePhaseContainer, PropertyType.Density, phaseMolWt)
+                                .LiquidSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, PropertyType.SpecificHeat, phaseMolWt)
                                 .LiquidViscosity = GetProperty(HvisL, ePhaseContainer, , 0)
                                 .LiquidThermalConductivity = GetProperty(Hlcond, ePhaseContainer, PropertyType.Other, 0.0#)
                                 .SurfaceTension = GetProperty(surfTension, ePhaseContainer)
@@ -613,7 +613,7 @@ DoEpilog:
                     ReDim Preserve phases(nLiqEq)
                     eoProperty = PM
                     phases(nLiqEq) = mPhaseC.GetEquilibriumPhase(nLiqEq)
-                    ePhaseTypeS = phases(nLiqEq).phaseType
+                    ePhaseTypeS = phases(nLiqEq).PhaseType
                     If phases(nLiqEq).PhaseStatus = ThContainersLib.tagPhaseStatusEnum.ePHSActive Then
                         ePhaseContainer = phases(nLiqEq)
                         eoProperty.EvaluatePhaseProperty(lMolVolId, phases(nLiqEq))
@@ -660,10 +660,10 @@ DoEpilog:
         Dim pProperty As PropertyPoint
         pProperty = objPropPoint
         With pProperty
-            .liquidDensity = m_Units.ConvertToInternal(objPropPoint.liquidDensity, UnitSystem.eUnitMeasure.eumDensity, UnitSystem.eUnitSet.eusZenrevikSI)
+            .LiquidDensity = m_Units.ConvertToInternal(objPropPoint.LiquidDensity, UnitSystem.eUnitMeasure.eumDensity, UnitSystem.eUnitSet.eusZenrevikSI)
             .Liquid2Density = m_Units.ConvertToInternal(objPropPoint.Liquid2Density, UnitSystem.eUnitMeasure.eumDensity, UnitSystem.eUnitSet.eusZenrevikSI)
 
-            .liquidSpecificHeat = m_Units.ConvertToInternal(objPropPoint.liquidSpecificHeat, UnitSystem.eUnitMeasure.eumSpecificHeat, UnitSystem.eUnitSet.eusZenrevikSI)
+            .LiquidSpecificHeat = m_Units.ConvertToInternal(objPropPoint.LiquidSpecificHeat, UnitSystem.eUnitMeasure.eumSpecificHeat, UnitSystem.eUnitSet.eusZenrevikSI)
             .Liquid2SpecificHeat = m_Units.ConvertToInternal(objPropPoint.Liquid2SpecificHeat, UnitSystem.eUnitMeasure.eumSpecificHeat, UnitSystem.eUnitSet.eusZenrevikSI)
 
             .LiquidViscosity = m_Units.ConvertToInternal(objPropPoint.LiquidViscosity, UnitSystem.eUnitMeasure.eumViscosity, UnitSystem.eUnitSet.eusZenrevikSI)
@@ -896,7 +896,7 @@ DoEpilog:
                         'Remove from current collection
                         colProperties.Remove(colProperties.Count - 1)
                     Else
-                        colProperties(colProperties.Count - 1).isBubblePoint = True
+                        colProperties(colProperties.Count - 1).IsBubblePoint = True
                         'Store enthalpy
                         HBubble = colProperties(colProperties.Count - 1).SpecificEnthalpy
                     End If
@@ -913,7 +913,7 @@ DoEpilog:
                 bBubbleOrDewPointNotFound = False
                 'Check if the bubble point was identified
                 If colProperties.Count > 0 Then
-                    If colProperties(colProperties.Count - 1).isBubblePoint Then 'Bubble point captured
+                    If colProperties(colProperties.Count - 1).IsBubblePoint Then 'Bubble point captured
                         colProperties.Remove(colProperties.Count - 1)
                     End If
                 End If
@@ -930,7 +930,7 @@ DoEpilog:
                             'Remove from current collection
                             colProperties.Remove(colProperties.Count - 1)
                         Else
-                            colProperties(colProperties.Count - 1).isBubblePoint = True
+                            colProperties(colProperties.Count - 1).IsBubblePoint = True
                             colProperties(colProperties.Count - 1).Quality = 0.0#
                             colProperties(colProperties.Count - 1).SpecificEnthalpy = colProperties(colProperties.Count - 1).LiquidPhaseEnthalpy
                             'Store enthalpy
@@ -953,7 +953,7 @@ DoEpilog:
                         'Remove from current collection
                         colProperties.Remove(colProperties.Count - 1)
                     Else
-                        colProperties(colProperties.Count - 1).isDewPoint = True
+                        colProperties(colProperties.Count - 1).IsDewPoint = True
                         'Store enthalpy
                         HDew = colProperties(colProperties.Count - 1).SpecificEnthalpy
                     End If
@@ -966,14 +966,14 @@ DoEpilog:
                 'Possible clash of liquid and dewpoints 
                 If Math.Abs(TDew - TBubble) < 0.1 And Math.Abs(HDew - HBubble) < 100 Then
                     'Many cases where hysys hangs in primary check for consistency below dew point
-                    If colProperties(colProperties.Count - 1).isDewPoint Or colProperties(colProperties.Count - 1).isBubblePoint Then 'Bubble point or dewpoint captured
+                    If colProperties(colProperties.Count - 1).IsDewPoint Or colProperties(colProperties.Count - 1).IsBubblePoint Then 'Bubble point or dewpoint captured
                         'Dew point region isn't fully captured
                         'Remove; try again with more appropriate wider range of pressures
                         colProperties.Remove(colProperties.Count - 1)
                     End If
                     ' When bubble and dew nearly coincide, within 0.1 in temperature and 100 in
                     ' enthalpy, up to two trailing bubble or dew points are removed.
-                    If colProperties(colProperties.Count - 1).isDewPoint Or colProperties(colProperties.Count - 1).isBubblePoint Then 'Bubble point or dewpoint captured
+                    If colProperties(colProperties.Count - 1).IsDewPoint Or colProperties(colProperties.Count - 1).IsBubblePoint Then 'Bubble point or dewpoint captured
                         'Dew point region isn't fully captured
                         'Remove; try again with more appropriate wider range of pressures
                         colProperties.Remove(colProperties.Count - 1)
@@ -986,12 +986,12 @@ DoEpilog:
                         ' either side of it are added and flagged as extra.
                         T0 = TBubble - 0.5
                         If FlashPT(P, T0, ThermoObject, fMole, colProperties, Units, MolWt) Then
-                            colProperties(colProperties.Count - 1).isExtraPoint = True
+                            colProperties(colProperties.Count - 1).IsExtraPoint = True
                         End If
                         P = CIntlSafeDbl(PressureLevel.Value)
                         T0 = TBubble + 0.5
                         If FlashPT(P, T0, ThermoObject, fMole, colProperties, Units, MolWt) Then
-                            colProperties(colProperties.Count - 1).isExtraPoint = True
+                            colProperties(colProperties.Count - 1).IsExtraPoint = True
                         End If
                     Else
                         'Dewpoint calculation is beyond start of range
@@ -1154,7 +1154,7 @@ EndSel:
                                 P = CIntlSafeDbl(PressureLevel.Value)
                                 T0 = T
                                 If FlashPT(P, T0, ThermoObject, fMole, colProperties, Units, MolWt) Then
-                                    colProperties(colProperties.Count - 1).isExtraPoint = True
+                                    colProperties(colProperties.Count - 1).IsExtraPoint = True
                                 End If
                             End If
                         End If
@@ -1171,7 +1171,7 @@ EndSel:
                                 P = CIntlSafeDbl(PressureLevel.Value)
                                 T0 = T
                                 If FlashPT(P, T0, ThermoObject, fMole, colProperties, Units, MolWt) Then
-                                    colProperties(colProperties.Count - 1).isExtraPoint = True
+                                    colProperties(colProperties.Count - 1).IsExtraPoint = True
                                 End If
                             End If
                         End If
@@ -1208,7 +1208,7 @@ EndSel:
                             P = CIntlSafeDbl(PressureLevel.Value)
                             T0 = T
                             If FlashPT(P, T0, ThermoObject, fMole, colProperties, Units, MolWt) Then
-                                colProperties(colProperties.Count - 1).isExtraPoint = True
+                                colProperties(colProperties.Count - 1).IsExtraPoint = True
                             End If
                         ElseIf TDew < T1 Then
                             T = TDew - 10
@@ -1216,7 +1216,7 @@ EndSel:
                             P = CIntlSafeDbl(PressureLevel.Value)
                             T0 = T
                             If FlashPT(P, T0, ThermoObject, fMole, colProperties, Units, MolWt) Then
-                                colProperties(colProperties.Count - 1).isExtraPoint = True
+                                colProperties(colProperties.Count - 1).IsExtraPoint = True
                             End If
                         End If
                     End If
@@ -1233,7 +1233,7 @@ EndSel:
                         P = CIntlSafeDbl(PressureLevel.Value)
                         T0 = T
                         If FlashPT(P, T0, ThermoObject, fMole, colProperties, Units, MolWt) Then
-                            colProperties(colProperties.Count - 1).isExtraPoint = True
+                            colProperties(colProperties.Count - 1).IsExtraPoint = True
                         End If
                         'Add extra point midway in 2-phase range except one phase at start and end if appropriate
                     End If
@@ -1319,8 +1319,8 @@ EndSel:
                          ByRef objD As PropertyPoint)
         If objS Is Nothing Then Exit Sub
         objD.Temperature = objS.Temperature
-        objD.liquidDensity = objS.liquidDensity
-        objD.liquidSpecificHeat = objS.liquidSpecificHeat
+        objD.LiquidDensity = objS.LiquidDensity
+        objD.LiquidSpecificHeat = objS.LiquidSpecificHeat
         objD.LiquidViscosity = objS.LiquidViscosity
         objD.LiquidThermalConductivity = objS.LiquidThermalConductivity
         objD.SurfaceTension = objS.SurfaceTension
@@ -1336,9 +1336,9 @@ EndSel:
         objD.VapourThermalConductivity = objS.VapourThermalConductivity
         objD.IsPropertiesComplete = objS.IsPropertiesComplete
         objD.IsValid = objS.IsValid
-        objD.isDewPoint = objS.isDewPoint
-        objD.isBubblePoint = objS.isBubblePoint
-        objD.isExtraPoint = objS.isExtraPoint
+        objD.IsDewPoint = objS.IsDewPoint
+        objD.IsBubblePoint = objS.IsBubblePoint
+        objD.IsExtraPoint = objS.IsExtraPoint
         objD.Liquid2Density = objS.Liquid2Density
         objD.Liquid2SpecificHeat = objS.Liquid2SpecificHeat
         objD.Liquid2Viscosity = objS.Liquid2Viscosity
