@@ -412,17 +412,17 @@ DoEpilog:
                                  ByRef mMolWeight As Object) As PropertyPoint
 
         Dim dMolecularWeight As Double
-        Dim empEnthalpy As Integer
+        Dim lEnthalpyId As Integer
         Dim lMolVolId As Integer
         Dim eoProperty As ThPropertyManagerLib.IThermoProperty
         Dim ePhaseContainer As ThContainersLib.IEnumeratedPropertyContainer
         Dim nLiqPh As Integer
         Dim lMoWei As Integer
         Dim phases(-1) As ThContainersLib.COTHPhase
-        Dim surfTension As Integer
+        Dim lSurfTensionId As Integer
         Dim phaseMolWt As Double
-        Dim Hlcond As Integer, Hliqsphct As Integer
-        Dim HvisL As Integer
+        Dim lThermCondId As Integer, lCpId As Integer
+        Dim lViscosityId As Integer
         Dim pProperty As PropertyPoint
         Dim nVapEq As Short
         Dim nLiqEq As Short
@@ -432,11 +432,11 @@ DoEpilog:
             pProperty.IsPropertiesComplete = True
             lMoWei = mPER.GetPropertyIDByName("MolecularWeight")
             lMolVolId = mPER.GetPropertyIDByName("MolarVolume")
-            Hliqsphct = mPER.GetPropertyIDByName("Cp")
-            HvisL = mPER.GetPropertyIDByName("Viscosity")
-            Hlcond = mPER.GetPropertyIDByName("ThermalConductivity")
-            surfTension = mPER.GetPropertyIDByName("SurfaceTension")
-            empEnthalpy = mPER.GetPropertyIDByName("Enthalpy")
+            lCpId = mPER.GetPropertyIDByName("Cp")
+            lViscosityId = mPER.GetPropertyIDByName("Viscosity")
+            lThermCondId = mPER.GetPropertyIDByName("ThermalConductivity")
+            lSurfTensionId = mPER.GetPropertyIDByName("SurfaceTension")
+            lEnthalpyId = mPER.GetPropertyIDByName("Enthalpy")
 
             ePhaseContainer = mPhase
             dMolecularWeight = ePhaseContainer.GetPropertyValue(mPER.GetPropertyIDByName("MolecularWeight"))
@@ -476,13 +476,13 @@ DoEpilog:
                     If phases(nVapEq).PhaseStatus = ThContainersLib.tagPhaseStatusEnum.ePHSActive Then
                         ePhaseContainer = phases(nVapEq)
                         eoProperty.EvaluatePhaseProperty(lMolVolId, phases(nVapEq))
-                        eoProperty.EvaluatePhaseProperty(HvisL, phases(nVapEq))
-                        eoProperty.EvaluatePhaseProperty(Hlcond, phases(nVapEq))
+                        eoProperty.EvaluatePhaseProperty(lViscosityId, phases(nVapEq))
+                        eoProperty.EvaluatePhaseProperty(lThermCondId, phases(nVapEq))
                         If ePhaseTypeS = ThContainersLib.tagPhaseTypeEnum.ePHTLiquid Then
-                            eoProperty.EvaluatePhaseProperty(surfTension, phases(nVapEq))
+                            eoProperty.EvaluatePhaseProperty(lSurfTensionId, phases(nVapEq))
                         End If
-                        eoProperty.EvaluatePhaseProperty(Hliqsphct, phases(nVapEq))
-                        eoProperty.EvaluatePhaseProperty(empEnthalpy, phases(nVapEq))
+                        eoProperty.EvaluatePhaseProperty(lCpId, phases(nVapEq))
+                        eoProperty.EvaluatePhaseProperty(lEnthalpyId, phases(nVapEq))
                         pProperty.SpecificEnthalpy = pProperty.SpecificEnthalpy + phases(nVapEq).Enthalpy * phases(nVapEq).PhaseFraction
                         'Properties must be converted from Zenrevik to internal units before assignment
                         ePhaseContainer = phases(nVapEq)
@@ -514,10 +514,10 @@ DoEpilog:
                                 ' Viscosity, conductivity and surface tension pass through
                                 ' unscaled, and a missing value comes back as Nothing.
                                 .LiquidDensity = GetProperty(lMolVolId, ePhaseContainer, PropertyType.Density, phaseMolWt)
-                                .LiquidSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, PropertyType.SpecificHeat, phaseMolWt)
-                                .LiquidViscosity = GetProperty(HvisL, ePhaseContainer, , 0)
-                                .LiquidThermalConductivity = GetProperty(Hlcond, ePhaseContainer, PropertyType.Other, 0.0#)
-                                .SurfaceTension = GetProperty(surfTension, ePhaseContainer)
+                                .LiquidSpecificHeat = GetProperty(lCpId, ePhaseContainer, PropertyType.SpecificHeat, phaseMolWt)
+                                .LiquidViscosity = GetProperty(lViscosityId, ePhaseContainer, , 0)
+                                .LiquidThermalConductivity = GetProperty(lThermCondId, ePhaseContainer, PropertyType.Other, 0.0#)
+                                .SurfaceTension = GetProperty(lSurfTensionId, ePhaseContainer)
                                 dFrac = phases(nVapEq).PhaseFraction
                                 Dim liquid As Double
                                 ' Phase fraction times molecular weight is the mass of this phase
@@ -547,10 +547,10 @@ DoEpilog:
                                 .LiquidPhase2Enthalpy = phases(nVapEq).Enthalpy / phaseMolWt
                                 .LiquidPhase2MolecularWeight = phaseMolWt
                                 .Liquid2Density = GetProperty(lMolVolId, ePhaseContainer, PropertyType.Density, phaseMolWt)
-                                .Liquid2SpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, PropertyType.SpecificHeat, phaseMolWt)
-                                .Liquid2Viscosity = GetProperty(HvisL, ePhaseContainer, , 0)
-                                .Liquid2ThermalConductivity = GetProperty(Hlcond, ePhaseContainer, PropertyType.Other, 0.0#)
-                                .Liquid2SurfaceTension = GetProperty(surfTension, ePhaseContainer)
+                                .Liquid2SpecificHeat = GetProperty(lCpId, ePhaseContainer, PropertyType.SpecificHeat, phaseMolWt)
+                                .Liquid2Viscosity = GetProperty(lViscosityId, ePhaseContainer, , 0)
+                                .Liquid2ThermalConductivity = GetProperty(lThermCondId, ePhaseContainer, PropertyType.Other, 0.0#)
+                                .Liquid2SurfaceTension = GetProperty(lSurfTensionId, ePhaseContainer)
                                 dFrac = phases(nVapEq).PhaseFraction
                                 Dim liquid2 As Double
                                 liquid2 = dFrac * phaseMolWt
@@ -574,9 +574,9 @@ DoEpilog:
                             .VapourPhaseEnthalpy = phases(nVapEq).Enthalpy / phaseMolWt
                             .VapourPhaseMolecularWeight = phaseMolWt
                             .VapourDensity = GetProperty(lMolVolId, ePhaseContainer, PropertyType.Density, phaseMolWt)
-                            .VapourSpecificHeat = GetProperty(Hliqsphct, ePhaseContainer, PropertyType.SpecificHeat, phaseMolWt)
-                            .VapourViscosity = GetProperty(HvisL, ePhaseContainer, , 0)
-                            .VapourThermalConductivity = GetProperty(Hlcond, ePhaseContainer, PropertyType.Other, 0.0#)
+                            .VapourSpecificHeat = GetProperty(lCpId, ePhaseContainer, PropertyType.SpecificHeat, phaseMolWt)
+                            .VapourViscosity = GetProperty(lViscosityId, ePhaseContainer, , 0)
+                            .VapourThermalConductivity = GetProperty(lThermCondId, ePhaseContainer, PropertyType.Other, 0.0#)
                             ' The vapour amount is assigned, not summed, so only the last active
                             ' vapour phase counts toward quality.
                             dVapourFlow = phases(nVapEq).PhaseFraction * phaseMolWt
@@ -617,13 +617,13 @@ DoEpilog:
                     If phases(nLiqEq).PhaseStatus = ThContainersLib.tagPhaseStatusEnum.ePHSActive Then
                         ePhaseContainer = phases(nLiqEq)
                         eoProperty.EvaluatePhaseProperty(lMolVolId, phases(nLiqEq))
-                        eoProperty.EvaluatePhaseProperty(HvisL, phases(nLiqEq))
-                        eoProperty.EvaluatePhaseProperty(Hlcond, phases(nLiqEq))
+                        eoProperty.EvaluatePhaseProperty(lViscosityId, phases(nLiqEq))
+                        eoProperty.EvaluatePhaseProperty(lThermCondId, phases(nLiqEq))
                         If ePhaseTypeS = ThContainersLib.tagPhaseTypeEnum.ePHTLiquid Then
-                            eoProperty.EvaluatePhaseProperty(surfTension, phases(nLiqEq))
+                            eoProperty.EvaluatePhaseProperty(lSurfTensionId, phases(nLiqEq))
                         End If
-                        eoProperty.EvaluatePhaseProperty(Hliqsphct, phases(nLiqEq))
-                        eoProperty.EvaluatePhaseProperty(empEnthalpy, phases(nLiqEq))
+                        eoProperty.EvaluatePhaseProperty(lCpId, phases(nLiqEq))
+                        eoProperty.EvaluatePhaseProperty(lEnthalpyId, phases(nLiqEq))
                         'Properties must be converted from Zenrevik to internal units before assignment
                         ePhaseContainer = phases(nLiqEq)
                         phaseMolWt = ePhaseContainer.GetPropertyValue(lMoWei)
