@@ -7,11 +7,12 @@ Namespace ThFlashManagerLib
     Public Class COTHFlashManager
         Private ReadOnly mCompounds As COTHCompoundCollection
         Private ReadOnly mPM As ThPropertyManagerLib.COTHPropertyManager
-        Private ReadOnly mPER As New ThPropertyManagerLib.COTHPropertyEnumerationRegistry
+        Private ReadOnly mPER As ThPropertyManagerLib.COTHPropertyEnumerationRegistry
 
-        Friend Sub New(ByVal Compounds As COTHCompoundCollection, ByVal PM As ThPropertyManagerLib.COTHPropertyManager)
+        Friend Sub New(ByVal Compounds As COTHCompoundCollection, ByVal PM As ThPropertyManagerLib.COTHPropertyManager, ByVal PER As ThPropertyManagerLib.COTHPropertyEnumerationRegistry)
             mCompounds = Compounds
             mPM = PM
+            mPER = PER
         End Sub
 
         ''' <summary>

@@ -11,7 +11,7 @@ Namespace ThermoDLLs
 
         Public Sub New()
             PM = New ThPropertyManagerLib.COTHPropertyManager(CCD)
-            FM = New ThFlashManagerLib.COTHFlashManager(CCD, PM)
+            FM = New ThFlashManagerLib.COTHFlashManager(CCD, PM, PER)
         End Sub
 
         ''' <summary>
